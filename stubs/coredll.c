@@ -16,7 +16,7 @@ int KernelIoControl(int code, void *in, int insize, unsigned char *out, int outs
     if (header[0] > outsize) return 0;
     memcpy(out, header, sizeof header);
     put(preset, out + 20, a);
-    if (b) put(platform, out + 20 + a, b);
+    put(platform, out + 20 + a, b);
     *returned = header[0];
     return 1;
 }
